@@ -95,7 +95,7 @@ Public Class DemoForm
 
 		Dim arrSuppportedFormats As String() = SupportedFormats.Split(New Char() {";"c})
 
-		strTestImagesLocation = m_strModulePath & "\Test_Images"
+		strTestImagesLocation = Path.Combine(m_strModulePath, "Test_Images")
 		If Directory.Exists(strTestImagesLocation) Then
 			For Each strFormat As String In arrSuppportedFormats
 				Dim nResult As Integer = -1

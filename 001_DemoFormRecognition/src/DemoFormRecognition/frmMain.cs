@@ -253,7 +253,7 @@ namespace DemoFormRecognition
 			// save the recognized text
 			string tempPath = Path.GetTempPath();
 			// The same file name is used on every run, so each result overwrites the previous one.
-			string resultFile = tempPath + "\\socr_formrec_res.txt";
+			string resultFile = Path.Combine(tempPath, "socr_formrec_res.txt");
 
 			StreamWriter writer = new StreamWriter(resultFile);
 			writer.Write(recognizedText);
@@ -261,7 +261,16 @@ namespace DemoFormRecognition
 			writer.Dispose();
 
 			// Opens the file in whatever program the shell associates with .txt.
-			System.Diagnostics.Process.Start(resultFile);
+			// Mono's Process.Start(document) fails with "Access denied" before it tries xdg-open,
+			// so on Linux the file is handed to xdg-open directly.
+			if (Environment.OSVersion.Platform == PlatformID.Unix)
+			{
+				System.Diagnostics.Process.Start("xdg-open", "\"" + resultFile + "\"");
+			}
+			else
+			{
+				System.Diagnostics.Process.Start(resultFile);
+			}
 		}
 
 		private void btnLoadImage_Click(object sender, EventArgs e)
