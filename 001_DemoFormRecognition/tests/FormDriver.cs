@@ -78,9 +78,11 @@ namespace DemoFormRecognition.Tests
             return Run(() => form.GetType().GetMethod(handler, Members).Invoke(form, new object[] { form, EventArgs.Empty }), fileName);
         }
 
+        /// <summary>A private field, or the property that stands for a Visual Basic WithEvents field.</summary>
         public static T Field<T>(object owner, string name)
         {
-            return (T)owner.GetType().GetField(name, Members).GetValue(owner);
+            FieldInfo field = owner.GetType().GetField(name, Members);
+            return (T)(field != null ? field.GetValue(owner) : owner.GetType().GetProperty(name, Members).GetValue(owner));
         }
 
         /// <summary>Lets the window work until done() holds; returns the highest value the bar showed.</summary>
