@@ -13,6 +13,8 @@ namespace DemoFormRecognition.Tests
         private readonly string imageFile, otherImageFile, templateFile;
         private readonly frmMain form;
         private readonly System.Collections.Generic.List<string> startMessages;
+        private readonly string resultFile = Path.Combine(Path.GetTempPath(), "socr_formrec_res.txt");
+        private static readonly string RegionTexts = "Form Recognition" + Environment.NewLine + Environment.NewLine + "Region Template" + Environment.NewLine + Environment.NewLine;
 
         public FrmMainTests()
         {
@@ -36,6 +38,14 @@ namespace DemoFormRecognition.Tests
         }
 
         private string Label(string name) => FormDriver.Field<Label>(form, name).Text;
+
+        private void StartRecognition()
+        {
+            File.Delete(resultFile);
+            FormDriver.Click(form, "btnLoadImage_Click", imageFile);
+            FormDriver.Click(form, "btnLoadTemplate_Click", templateFile);
+            FormDriver.Click(form, "btnRecognize_Click");
+        }
 
         [Fact]
         public void Start_OpensWindowWithEngineInitialised()
@@ -78,7 +88,6 @@ namespace DemoFormRecognition.Tests
         [Fact]
         public void Recognize_WritesRegionTextsAndOpensResult()
         {
-            string resultFile = Path.Combine(Path.GetTempPath(), "socr_formrec_res.txt");
             File.Delete(resultFile);
             File.Delete(FormDriver.OpenedFile);
             FormDriver.Click(form, "btnLoadImage_Click", imageFile);
@@ -90,9 +99,24 @@ namespace DemoFormRecognition.Tests
 
             Assert.True(highest > 0);
             Assert.Equal(0, bar.Value);
-            string nl = Environment.NewLine;
-            Assert.Equal("Form Recognition" + nl + nl + "Region Template" + nl + nl, File.ReadAllText(resultFile));
+            Assert.Equal(RegionTexts, File.ReadAllText(resultFile));
             Assert.Equal(resultFile, File.ReadAllText(FormDriver.OpenedFile).Trim());
+        }
+
+        [Fact]
+        public void LoadDuringRecognition_LeavesItsPageAndRegions()
+        {
+            string oneRegion = Path.Combine(dir, "one.sort");
+            File.WriteAllText(oneRegion, "0 10 600 70\n");
+            StartRecognition();
+
+            FormDriver.Click(form, "btnLoadImage_Click", otherImageFile);
+            FormDriver.Click(form, "btnLoadTemplate_Click", oneRegion);
+            FormDriver.PumpUntil(() => !FormDriver.Field<bool>(form, "m_bActiveRecognition"), FormDriver.Field<ProgressBar>(form, "progressRecognition"));
+
+            Assert.Equal(imageFile, Label("lblLoadImageFile"));
+            Assert.Equal(templateFile, Label("lblLoadTemplateFile"));
+            Assert.Equal(RegionTexts, File.ReadAllText(resultFile));
         }
 
         [Fact]
@@ -101,6 +125,17 @@ namespace DemoFormRecognition.Tests
             FormDriver.Click(form, "btnLoadImage_Click", imageFile);
             form.Close();
 
+            Assert.Equal(-1, SmartOcrSdkExports.OCR_GetRegionCountInPage(0));
+        }
+
+        [Fact]
+        public void Close_DuringRecognition_LetsItFinishThenReleasesEngine()
+        {
+            StartRecognition();
+
+            form.Close();
+
+            Assert.Equal(RegionTexts, File.ReadAllText(resultFile));
             Assert.Equal(-1, SmartOcrSdkExports.OCR_GetRegionCountInPage(0));
         }
 

@@ -88,6 +88,11 @@ Public Class DemoForm
 	End Sub
 
 	Private Sub btnLoad_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnLoad.Click
+		' No pages are added while a recognition thread is still running.
+		If m_bActiveRecognition Then
+			Return
+		End If
+
 		Dim strTestImagesLocation As String
 		Dim arrFiles As String()
 
@@ -102,6 +107,10 @@ Public Class DemoForm
 				arrFiles = Directory.GetFiles(strTestImagesLocation, strFormat)
 
 				For Each strFileName As String In arrFiles
+					' On Windows "*.tif" also matches ".tiff" files, which "*.tiff" lists again.
+					If Not String.Equals(Path.GetExtension(strFileName), Path.GetExtension(strFormat), StringComparison.OrdinalIgnoreCase) Then
+						Continue For
+					End If
 					nResult = OCR_AddPageFromImage(strFileName)
 					If nResult <> -1 Then
 						' Add to loaded images list 
@@ -193,6 +202,14 @@ Public Class DemoForm
 	End Sub
 
 	Private Sub DemoForm_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles MyBase.FormClosing
+		' A running recognition stops at its next progress event and ends first: it uses the engine,
+		' and its Invoke calls on the progress bar are served here.
+		m_bCancelRequested = True
+		While m_bActiveRecognition
+			Application.DoEvents()
+			Thread.Sleep(10)
+		End While
+
 		' Errors are swallowed so closing still works, for example when the DLL never loaded.
 		Try
 			OCR_ReleaseAll()

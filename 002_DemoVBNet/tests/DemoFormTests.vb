@@ -128,8 +128,10 @@ Public Class DemoFormTests
 		Dim bar As ProgressBar = Control(Of ProgressBar)("prgRecognition")
 		FormDriver.Click(m_Form, "btnLoad_Click")
 		FormDriver.Click(m_Form, "btnRecognize_Click")
-		' Save does nothing while a recognition runs
+		' Save and Load do nothing while a recognition runs
 		Assert.Empty(FormDriver.Click(m_Form, "btnSave_Click"))
+		FormDriver.Click(m_Form, "btnLoad_Click")
+		Assert.Equal(2, Control(Of ListBox)("lstLoadedImages").Items.Count)
 
 		' past the first of the two pages
 		FormDriver.PumpUntil(Function() bar.Value > 50, bar)
@@ -166,6 +168,17 @@ Public Class DemoFormTests
 
 		m_Form.Close()
 
+		Assert.Equal(-1, OCR_GetRegionCountInPage(0))
+	End Sub
+
+	<Fact>
+	Public Sub Close_DuringRecognition_StopsItThenReleasesEngine()
+		FormDriver.Click(m_Form, "btnLoad_Click")
+		FormDriver.Click(m_Form, "btnRecognize_Click")
+
+		m_Form.Close()
+
+		Assert.False(FormDriver.Field(Of Boolean)(m_Form, "m_bActiveRecognition"))
 		Assert.Equal(-1, OCR_GetRegionCountInPage(0))
 	End Sub
 

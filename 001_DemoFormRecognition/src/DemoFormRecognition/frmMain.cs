@@ -173,7 +173,7 @@ namespace DemoFormRecognition
 			}
 		}
 
-		private bool m_bActiveRecognition;
+		private volatile bool m_bActiveRecognition;
 
 		private string m_strImageFile;
 		private string m_strTemplateFile;
@@ -194,14 +194,14 @@ namespace DemoFormRecognition
 			// hide the progress bar
 			progressRecognition.Invoke(m_UpdateProgress, 0);
 
-			// Cleared on the worker thread after the progress bar is reset, so a new recognition
-			// can start once this one has returned, whether or not it succeeded.
-			m_bActiveRecognition = false;
-
 			if (retVal != -1)
 			{
 				DisplayRecognizedTextFromRegions();
 			}
+
+			// Cleared on the worker thread once the region texts are read and written, so a new
+			// recognition can start once this one has finished, whether or not it succeeded.
+			m_bActiveRecognition = false;
 		}
 
 		/// <summary>
@@ -275,6 +275,12 @@ namespace DemoFormRecognition
 
 		private void btnLoadImage_Click(object sender, EventArgs e)
 		{
+			// the pages stay as they are while a recognition thread is still running
+			if (m_bActiveRecognition)
+			{
+				return;
+			}
+
 			OpenFileDialog dlg = new OpenFileDialog();
 			dlg.Title = "Open Image File";
 			dlg.Filter = "JPEG Images|*.jpg;*.jpeg|TIFF images|*.tif;*.tiff|PMG Images|*.png|GIF Images|*.gif|Bitmaps|*.bmp|All images|*.jpg;*.jpeg;*.tif;*.tiff;*.png;*.gif;*.bmp";
@@ -312,6 +318,12 @@ namespace DemoFormRecognition
 
 		private void btnLoadTemplate_Click(object sender, EventArgs e)
 		{
+			// the regions stay as they are while a recognition thread is still running
+			if (m_bActiveRecognition)
+			{
+				return;
+			}
+
 			// load template file for the already loaded image
 			if (File.Exists(m_strImageFile))
 			{
@@ -372,6 +384,14 @@ namespace DemoFormRecognition
 		/// </summary>
 		private void frmMain_FormClosing(object sender, FormClosingEventArgs e)
 		{
+			// a running recognition thread finishes first: it uses the engine, and its Invoke
+			// calls on the progress bar are served here
+			while (m_bActiveRecognition)
+			{
+				Application.DoEvents();
+				Thread.Sleep(10);
+			}
+
 			// release all SDK resources - engine instances, loaded or created pages etc
 			try
 			{
