@@ -98,11 +98,11 @@ Public Class DemoForm
 
 		Dim SupportedFormats As String = "*.png;*.bmp;*.tif;*.tiff;*.jpg;*.jpeg;*.gif"
 
-		Dim arrSuppportedFormats As String() = SupportedFormats.Split(New Char() {";"c})
+		Dim arrSupportedFormats As String() = SupportedFormats.Split(New Char() {";"c})
 
 		strTestImagesLocation = Path.Combine(m_strModulePath, "Test_Images")
 		If Directory.Exists(strTestImagesLocation) Then
-			For Each strFormat As String In arrSuppportedFormats
+			For Each strFormat As String In arrSupportedFormats
 				Dim nResult As Integer = -1
 				arrFiles = Directory.GetFiles(strTestImagesLocation, strFormat)
 

@@ -178,7 +178,7 @@ namespace DemoFormRecognition
 		private string m_strImageFile;
 		private string m_strTemplateFile;
 
-		// defines a delegate for singaling the progress update
+		// defines a delegate for signaling the progress update
 		private delegate void UpdateProgressDelegate(int value);
 		private UpdateProgressDelegate m_UpdateProgress;
 

@@ -25,7 +25,7 @@ namespace SmartOcrSdk
         /* like - OCR_EVENT_DATA */
         [In, MarshalAs(UnmanagedType.I4)] int nEvent,
 
-        /* constains a handle to a bitmap with scanned data */
+        /* contains a handle to a bitmap with scanned data */
         [In] nint hBitmap,
 
         /* reserved - not used in this sample code */
