@@ -39,12 +39,13 @@ namespace DemoFormRecognition.Tests
 
         private string Label(string name) => FormDriver.Field<Label>(form, name).Text;
 
-        private void StartRecognition()
+        // loads the image and the template, then clicks Recognize; returns that click's messages
+        private System.Collections.Generic.List<string> StartRecognition()
         {
             File.Delete(resultFile);
             FormDriver.Click(form, "btnLoadImage_Click", imageFile);
             FormDriver.Click(form, "btnLoadTemplate_Click", templateFile);
-            FormDriver.Click(form, "btnRecognize_Click");
+            return FormDriver.Click(form, "btnRecognize_Click");
         }
 
         [Fact]
@@ -88,13 +89,10 @@ namespace DemoFormRecognition.Tests
         [Fact]
         public void Recognize_WritesRegionTextsAndOpensResult()
         {
-            File.Delete(resultFile);
             File.Delete(FormDriver.OpenedFile);
-            FormDriver.Click(form, "btnLoadImage_Click", imageFile);
-            FormDriver.Click(form, "btnLoadTemplate_Click", templateFile);
             var bar = FormDriver.Field<ProgressBar>(form, "progressRecognition");
 
-            Assert.Empty(FormDriver.Click(form, "btnRecognize_Click"));
+            Assert.Empty(StartRecognition());
             int highest = FormDriver.PumpUntil(() => File.Exists(FormDriver.OpenedFile), bar);
 
             Assert.True(highest > 0);
